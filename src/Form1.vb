@@ -112,7 +112,7 @@ Public Class Form1
             End If
 
             ' The date read from the ini file is kept for the change check during startup.
-            update_lotw_user_date_mae = update_lotw_user_date
+            update_lotw_user_date_mae = LoTW_Users_update
 
             ToolStripStatusLabel1.Text = "    " & "get_CtyMng.exe   ver : " & AppVersion & "          @EVVOTEC"
 
@@ -1640,6 +1640,10 @@ Public Class Form1
     ''' placeholder coordinates that would restore it off screen.
     ''' </summary>
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+        ' Mono raises FormClosing again from inside Application.Exit; that nested call returns here.
+        Static closing As Boolean
+        If closing Then Exit Sub
+        closing = True
 
         Select Case Me.WindowState
             Case FormWindowState.Normal

@@ -25,7 +25,7 @@ Module IniFile
     Public Declare Function WritePrivateProfileString Lib "kernel32" _
         Alias "WritePrivateProfileStringA" _
         (ByVal lpApplicationName As String, ByVal lpKeyName As String, _
-         ByVal lpString As String, ByVal lpFileName As String) As Integer
+         <MarshalAs(UnmanagedType.LPStr)> ByVal lpString As String, ByVal lpFileName As String) As Integer
 
     Public Declare Function GetPrivateProfileSection Lib "kernel32" _
         Alias "GetPrivateProfileSectionA" _
