@@ -1640,10 +1640,6 @@ Public Class Form1
     ''' placeholder coordinates that would restore it off screen.
     ''' </summary>
     Private Sub Form1_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        ' Mono raises FormClosing again from inside Application.Exit; that nested call returns here.
-        Static closing As Boolean
-        If closing Then Exit Sub
-        closing = True
 
         Select Case Me.WindowState
             Case FormWindowState.Normal
@@ -1655,7 +1651,10 @@ Public Class Form1
 
                 save_posi_Form1()
         End Select
-        Application.Exit()
+        ' The program ends here. Under Mono, Application.Exit would raise FormClosing again, a message
+        ' box shown by code that runs on after an Application.Exit takes the quit message, and
+        ' Environment.Exit waits on the finalizers while Application.Exit holds its lock.
+        Process.GetCurrentProcess().Kill()
     End Sub
 
     ''' <summary>

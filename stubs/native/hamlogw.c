@@ -2,12 +2,14 @@
  * beside. Built under that file name so that the program finds it among the processes.
  *   Hamlogw.exe                              owns "TThwin" and prints each command it receives
  *   Hamlogw.exe send CALL DATE CODE QTH      hands a contact to the running one, which sends it
- *                                            to get_CtyMng with its answer to the next message */
+ *                                            to get_CtyMng with its answer to the next message;
+ *                                            contacts handed on together go one by one, in order */
 #include <poll.h>
 #include <stdlib.h>
 #include "window.h"
 
 #define FIELDS 15
+#define QUEUED 64
 
 /* Line i (0-based, CRLF-separated) of a DATA.TXT record, copied into out. */
 static void record_line(const char *record, int i, char *out, size_t size)
@@ -61,8 +63,8 @@ static void run_window(void)
 {
     char handle_name[16];
     int handle = (int)getpid();
-    char *pending = NULL;
-    int pending_length = 0;
+    char *pending[QUEUED];
+    int pending_length[QUEUED], first = 0, count = 0;
     snprintf(handle_name, sizeof handle_name, "%d", handle);
     struct pollfd fds[2] = {{listen_on("class", "TThwin"), POLLIN, 0},
                             {listen_on("handle", handle_name), POLLIN, 0}};
@@ -84,24 +86,26 @@ static void run_window(void)
             switch (req[0]) {
             case OP_COPYDATA:
                 print_command(req[1], text);
-                if (pending) ans[1] = pending_length;
+                if (count > 0) ans[1] = pending_length[first];
                 break;
             case OP_FOREGROUND:
                 printf("SetForegroundWindow %d\n", req[1]);
                 break;
             case OP_QUEUE:
-                free(pending);
-                pending = text;
-                pending_length = req[3];
+                if (count == QUEUED) break;
+                pending[(first + count) % QUEUED] = text;
+                pending_length[(first + count) % QUEUED] = req[3];
+                count++;
                 text = NULL;
                 printf("contact queued\n");
                 break;
             }
             fflush(stdout);
             if (write_all(fd, ans, sizeof ans) == 0 && ans[1] > 0 &&
-                write_all(fd, pending, (size_t)ans[1]) == 0) {
-                free(pending);
-                pending = NULL;
+                write_all(fd, pending[first], (size_t)ans[1]) == 0) {
+                free(pending[first]);
+                first = (first + 1) % QUEUED;
+                count--;
             }
             free(text);
             close(fd);

@@ -19,20 +19,22 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub MissingDataFileIsReportedBeforeStartupGoesOn()
+    Public Sub MissingDataFileIsReportedAndEndsTheProgram()
         Using run As New ProgramRun()
             IO.File.Delete(Path.Combine(run.Folder, "cty_dir.csv"))
             run.Start()
-            Dim form = ""
+            Dim form As String = Nothing
             Assert.True(ProgramRun.WaitFor(Function()
                                                form = ProgramRun.Window("^ 20")
                                                Return form IsNot Nothing
                                            End Function))
             Assert.True(ProgramRun.WaitFor(Function()
                                                Dim active = ProgramRun.Xdotool("getactivewindow")
-                                               Return active <> "" AndAlso active <> form AndAlso ProgramRun.Xdotool("getwindowname " & active) = ""
+                                               Return active <> form AndAlso ProgramRun.Xdotool("getwindowname " & active) = ""
                                            End Function), "no report on top of the form")
             Assert.Equal(0, ProgramRun.Count(run.LoggingProgram, "^15 "))
+            ProgramRun.Xdotool("key Return")
+            Assert.True(run.Ended(), "still running after the report")
         End Using
     End Sub
 
@@ -117,7 +119,7 @@ Public Class StartTests
             run.StartAndWait()
             Dim form = run.ShowForm()
             ProgramRun.Xdotool($"windowmove --sync {form} 300 200")
-            ProgramRun.Xdotool($"key --window {form} alt+F4")
+            ProgramRun.Xdotool($"windowactivate --sync {form} key alt+F4")
             Assert.True(run.Ended(), "closing did not end the program")
             Assert.Contains("Form1_Top=200" & vbCrLf & "Form1_Left=300" & vbCrLf, run.File("get_CtyMng_posi.ini"))
         End Using
