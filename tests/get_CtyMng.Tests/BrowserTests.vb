@@ -1,0 +1,38 @@
+''' <summary>The 425DXNews manager update and the JARL member search, through the browser stand-in.</summary>
+Public Class BrowserTests
+    <Fact>
+    Public Sub NewEvenBulletinIsParsedIntoTheManagerList()
+        Using run As New ProgramRun()
+            run.StartAndWait()
+            Assert.True(ProgramRun.WaitFor(Function() run.Setting("DX425News_no_ini") = "1702"), "bulletin not taken")
+            Assert.True(ProgramRun.WaitFor(Function() run.File("mng_full.txt").Contains("JW5XX,@LA5XX,#1702,2026_12_05")), "mng_full.txt not rebuilt")
+            Assert.Equal("5 December 2026", run.Setting("DX425News_update"))
+            Assert.Contains("A35XX,@ZL1ABC_direct_@ZL1DEF_buro,#1702,2026_12_05", run.File("mng_full.txt"))
+            Assert.Contains("VP8ABC,@G3XYZ,#1700,2026_11_14", run.File("mng_full.txt"))
+            Assert.Contains("9G1AA,@G4XYZ_or_W1XYZ,#1702", run.File("DX425News\txt\mng_full.txt_0"))
+            Assert.Equal("5R8ABC,@F6XYZ_CW,#1702,2026_12_05" & vbCrLf & "5R8ABC,@IK2ABC_SSB,#1702,2026_12_05" & vbCrLf,
+                         run.File("DX425News\txt\mng_full.txt_CW_SSB"))
+            Assert.Equal("XT2xx,@F5XYZ,#1702,2026_12_05" & vbCrLf, run.File("DX425News\txt\mng_full.txt_xx"))
+            Assert.Equal("C5XX#,@EA5XYZ,#1702,2026_12_05" & vbCrLf, run.File("DX425News\txt\mng_full.txt_#"))
+            Assert.Equal(run.File("web/site/www.425dxn.org/425/bulletins/1702.html"), run.File("DX425News\html\1702.html"))
+            run.Stop()
+            run.StartAndWait()
+            run.Send("JW5XX")
+            Assert.True(ProgramRun.WaitFor(Function() run.LoggingProgram.Contains("Remarks2=[@LA5XX]")), "the new manager is not found")
+            Assert.Equal(1, ProgramRun.Count(run.Requests, "1702\.html$"))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub JarlMemberSearchShowsTheResultLines()
+        Using run As New ProgramRun()
+            run.StartAndWait()
+            Assert.True(ProgramRun.WaitFor(Function() run.Requests.Contains("MemberSearch.aspx?Language=Jp")))
+            run.Send("JA1ABC")
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.HasWindow("^○ YES$") AndAlso ProgramRun.HasWindow("^QSLカードの転送ができます。$")), "no member lines")
+            run.Send("JA9ZZZ")
+            Assert.True(ProgramRun.WaitFor(Function() run.Requests.Contains("txtCallSign=JA9ZZZ")))
+            Assert.True(ProgramRun.WaitFor(Function() Not ProgramRun.HasWindow("^○ YES$")), "Label10 kept the last member")
+        End Using
+    End Sub
+End Class
