@@ -15,6 +15,13 @@ Public Class StartTests
             Assert.Equal("no", run.Setting("thw_window_active"))
             Assert.Equal("no", run.Setting("this_window_active"))
             Assert.Equal("yes", run.Setting("auto_download"))
+            ' Read back on the next start, every key is written again, an unset one empty.
+            run.Stop()
+            run.StartAndWait()
+            For Each key In {"get_ver", "set_mng_rmks", "cty_dat_ver_ini", "DX425News_no_ini", "auto_download", "thw_window_active",
+                             "cty_dat_update", "DX425News_update", "LoTW_Users_update", "disp_msgbox", "this_window_active"}
+                Assert.NotNull(run.Setting(key))
+            Next
         End Using
     End Sub
 
