@@ -147,7 +147,7 @@ int WritePrivateProfileStringA(const char *section, const char *key, const char 
 
 /* A URL aimed at STUB_WEB_BASE when it is set: "https://host/path" becomes
  * "$STUB_WEB_BASE/host/path". */
-char *stub_url(const char *url)
+static char *stub_url(const char *url)
 {
     const char *base = getenv("STUB_WEB_BASE");
     const char *rest = strstr(url, "://");

@@ -20,6 +20,7 @@ Public Class BrowserTests
             run.Send("JW5XX")
             Assert.True(ProgramRun.WaitFor(Function() run.LoggingProgram.Contains("Remarks2=[@LA5XX]")), "the new manager is not found")
             Assert.Equal(1, ProgramRun.Count(run.Requests, "1702\.html$"))
+            Assert.Equal(0, ProgramRun.Count(run.Requests, "1703\.html$"))
         End Using
     End Sub
 

@@ -109,13 +109,20 @@ Public Class StartTests
     End Sub
 
     <Fact>
-    Public Sub InfoMenuShowsTheLatestDataBox()
+    Public Sub InfoAndJarlHelpMenusShowTheirBoxes()
         Using run As New ProgramRun()
             run.WriteFile("get_CytMng.ini", Shown)
             run.StartAndWait()
-            run.ShowForm()
+            Dim form = run.ShowForm()
             ProgramRun.Click("^MenuStrip1$", 83, 10)
-            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.HasWindow("最新データ取得情報"), 10))
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.HasWindow("最新データ取得情報"), 10), "no Info box")
+            ProgramRun.Xdotool("key Return")
+            Assert.True(ProgramRun.WaitFor(Function() Not ProgramRun.HasWindow("最新データ取得情報"), 10))
+            ProgramRun.Click("^MenuStrip1$", 170, 10)
+            Assert.True(ProgramRun.WaitFor(Function()
+                                               Dim active = ProgramRun.Xdotool("getactivewindow")
+                                               Return active <> form AndAlso ProgramRun.Xdotool("getwindowname " & active) = ""
+                                           End Function, 10), "no JARL help box")
         End Using
     End Sub
 
