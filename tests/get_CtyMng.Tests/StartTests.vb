@@ -35,10 +35,7 @@ Public Class StartTests
                                                form = ProgramRun.Window("^ 20")
                                                Return form IsNot Nothing
                                            End Function))
-            Assert.True(ProgramRun.WaitFor(Function()
-                                               Dim active = ProgramRun.Xdotool("getactivewindow")
-                                               Return active <> form AndAlso ProgramRun.Xdotool("getwindowname " & active) = ""
-                                           End Function), "no report on top of the form")
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.UntitledBoxOver(form)), "no report on top of the form")
             Assert.Equal(0, ProgramRun.Count(run.LoggingProgram, "^15 "))
             ProgramRun.Xdotool("key Return")
             Assert.True(run.Ended(), "still running after the report")
@@ -119,10 +116,7 @@ Public Class StartTests
             ProgramRun.Xdotool("key Return")
             Assert.True(ProgramRun.WaitFor(Function() Not ProgramRun.HasWindow("最新データ取得情報"), 10))
             ProgramRun.Click("^MenuStrip1$", 170, 10)
-            Assert.True(ProgramRun.WaitFor(Function()
-                                               Dim active = ProgramRun.Xdotool("getactivewindow")
-                                               Return active <> form AndAlso ProgramRun.Xdotool("getwindowname " & active) = ""
-                                           End Function, 10), "no JARL help box")
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.UntitledBoxOver(form), 10), "no JARL help box")
         End Using
     End Sub
 
