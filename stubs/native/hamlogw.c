@@ -5,7 +5,6 @@
  *                                            to get_CtyMng with its answer to the next message;
  *                                            contacts handed on together go one by one, in order */
 #include <poll.h>
-#include <stdlib.h>
 #include "window.h"
 
 #define FIELDS 15
@@ -127,17 +126,11 @@ static int send_contact(char **argv)
         if (i > 0) strncat(record, "\r\n", sizeof record - strlen(record) - 1);
         if (field[i]) strncat(record, field[i], sizeof record - strlen(record) - 1);
     }
-    struct sockaddr_un addr;
-    socklen_t len = window_address(&addr, "class", "TThwin");
-    int32_t req[4] = {OP_QUEUE, 0, 0, (int32_t)strlen(record)}, ans[2];
-    int fd = socket(AF_UNIX, SOCK_STREAM, 0);
-    if (fd < 0 || connect(fd, (struct sockaddr *)&addr, len) != 0 ||
-        write_all(fd, req, sizeof req) != 0 || write_all(fd, record, strlen(record)) != 0 ||
-        read_all(fd, ans, sizeof ans) != 0) {
+    /* The window answers with its handle, never 0. */
+    if (call_window("class", "TThwin", OP_QUEUE, 0, 0, record, (int)strlen(record), NULL, NULL) == 0) {
         fprintf(stderr, "Hamlogw: no TThwin window is running\n");
         return 1;
     }
-    close(fd);
     return 0;
 }
 

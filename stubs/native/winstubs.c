@@ -190,35 +190,6 @@ typedef struct {
     char *lpData;
 } COPYDATASTRUCT;
 
-/* Sends a request to the window's socket; returns the answer (0 when no window answers) and
- * hands back any bytes that came with it in *data (malloc'd) and *length. */
-static int call_window(const char *kind, const char *name, int op, int a, int b,
-                       const char *bytes, int n, char **data, int *length)
-{
-    struct sockaddr_un addr;
-    socklen_t len = window_address(&addr, kind, name);
-    int32_t req[4] = {op, a, b, n}, ans[2] = {0, 0};
-    int fd = socket(AF_UNIX, SOCK_STREAM, 0);
-    if (data) *data = NULL;
-    if (fd < 0) return 0;
-    if (connect(fd, (struct sockaddr *)&addr, len) != 0 || write_all(fd, req, sizeof req) != 0 ||
-        (n > 0 && write_all(fd, bytes, (size_t)n) != 0) || read_all(fd, ans, sizeof ans) != 0) {
-        close(fd);
-        return 0;
-    }
-    if (ans[1] > 0) {
-        char *buf = malloc((size_t)ans[1]);
-        if (read_all(fd, buf, (size_t)ans[1]) == 0 && data) {
-            *data = buf;
-            *length = ans[1];
-        } else {
-            free(buf);
-        }
-    }
-    close(fd);
-    return ans[0];
-}
-
 static int call_handle(int hwnd, int op, int a, int b, const char *bytes, int n, char **data,
                        int *length)
 {
