@@ -204,6 +204,20 @@ void *FindWindow(const char *class_name, const char *window_name)
     return (void *)(intptr_t)call_window("class", class_name, OP_FIND, 0, 0, NULL, 0, NULL, NULL);
 }
 
+/* A new block of size bytes below 2 GiB, or NULL when no place there is free: the first free
+ * place from 1 MiB on, in steps of 1 MiB (a multiple of every page size). A kernel that does not
+ * know MAP_FIXED_NOREPLACE takes the address as a hint only, so the block must be where asked. */
+static void *map_low(size_t size)
+{
+    for (uintptr_t at = 0x100000; at + size <= 0x80000000u; at += 0x100000) {
+        void *block = mmap((void *)at, size, PROT_READ | PROT_WRITE,
+                           MAP_PRIVATE | MAP_ANONYMOUS | MAP_FIXED_NOREPLACE, -1, 0);
+        if (block == (void *)at) return block;
+        if (block != MAP_FAILED) munmap(block, size);
+    }
+    return NULL;
+}
+
 /* Posts WM_COPYDATA with the bytes to the form, as Mono's X11 driver takes a posted message:
  * a ClientMessage "_SWF_PostMessageAtom" with {hwnd, message, wParam, lParam}. The data block
  * lies below 2 GiB, since the X11 wire carries 32 bits of lParam. */
@@ -211,9 +225,8 @@ static void post_copydata(long form, long sender, const char *bytes, int n)
 {
     static Display *display;
     if (!display && !(display = XOpenDisplay(NULL))) return;
-    COPYDATASTRUCT *cds = mmap(NULL, sizeof *cds + (size_t)n + 1, PROT_READ | PROT_WRITE,
-                               MAP_PRIVATE | MAP_ANONYMOUS | MAP_32BIT, -1, 0);
-    if (cds == MAP_FAILED) return;
+    COPYDATASTRUCT *cds = map_low(sizeof *cds + (size_t)n + 1);
+    if (!cds) return;
     cds->lpData = (char *)(cds + 1);
     memcpy(cds->lpData, bytes, (size_t)n);
     cds->lpData[n] = 0;
