@@ -29,8 +29,8 @@ Module Module3
             ' when unzip_sub opens it.
             IniFile.LastResult = URLDownloadToFile(0, cty_dat_ver_web_url, save_fileName3, 0, 0)
         Catch ex As Exception
-            ' Application.Exit returns to the caller, so code after each Catch in these methods
-            ' still runs.
+            ' Application.Exit raises Form1_FormClosing, which ends the program, so no code after
+            ' a Catch in these methods runs.
             MessageBox.Show("Module3.vb_DL_ctydat_sub()" & vbCrLf & ex.Message)
             Application.Exit()
         End Try
@@ -527,6 +527,8 @@ Module Module3
                 objReader4 = New StreamReader(fileName42, System.Text.Encoding.Default)
                 tmp_mae = objReader4.ReadLine
                 ForwardFilePointer = 0
+                ' ForwardFilePointer1 is 1 while tmp_mae is already written as part of a merged line.
+                ForwardFilePointer1 = 0
                 Do Until objReader4.Peek() = -1
                     tmp = objReader4.ReadLine
                     ForwardFilePointer = ForwardFilePointer + 1
@@ -537,7 +539,7 @@ Module Module3
                         PrintLine(fileNo7, tmp_mae)
                         PrintLine(fileNo5, tmp_mae)
                         If InStr(words1(j), "#") > 0 Then
-                            PrintLine(fileNo9, words1(j) & ",@" & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
+                            PrintLine(fileNo9, words1(j) & "," & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
                         End If
                     ElseIf ForwardFilePointer = 1 And words1(0) = words2(0) Then
                         ' The merged line keeps the first line's callsign, issue and date, and
@@ -546,24 +548,37 @@ Module Module3
                         PrintLine(fileNo7, buf)
                         PrintLine(fileNo5, buf)
                         If InStr(words1(j), "#") > 0 Then
-                            PrintLine(fileNo9, words1(j) & ",@" & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
+                            PrintLine(fileNo9, words1(j) & "," & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
                         End If
+                        ForwardFilePointer1 = 1
                     ElseIf ForwardFilePointer > 1 And words1(0) <> words2(0) Then
-                        PrintLine(fileNo7, tmp)
-                        PrintLine(fileNo5, tmp)
-                        If InStr(words1(j), "#") > 0 Then
-                            PrintLine(fileNo9, words1(j) & ",@" & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
+                        If ForwardFilePointer1 = 0 Then
+                            PrintLine(fileNo7, tmp_mae)
+                            PrintLine(fileNo5, tmp_mae)
+                            If InStr(words1(j), "#") > 0 Then
+                                PrintLine(fileNo9, words1(j) & "," & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
+                            End If
                         End If
+                        ForwardFilePointer1 = 0
                     ElseIf ForwardFilePointer > 1 And words1(0) = words2(0) Then
                         buf = words1(0) & "," & words1(1) & "_" & words2(1) & "," & words1(2) & "," & words1(3)
                         PrintLine(fileNo7, buf)
                         PrintLine(fileNo5, buf)
                         If InStr(words1(j), "#") > 0 Then
-                            PrintLine(fileNo9, words1(j) & ",@" & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
+                            PrintLine(fileNo9, words1(j) & "," & words1(j + 1) & ",#" & DX425News_no & "," & DX425News_date_yyyy_mm_dd)
                         End If
+                        ForwardFilePointer1 = 1
                     End If
                     tmp_mae = tmp
                 Loop
+                ' The last line, or the only one, is written here unless it was merged.
+                If ForwardFilePointer1 = 0 Then
+                    PrintLine(fileNo7, tmp_mae)
+                    PrintLine(fileNo5, tmp_mae)
+                    If InStr(Split(tmp_mae, ",")(j), "#") > 0 Then
+                        PrintLine(fileNo9, tmp_mae)
+                    End If
+                End If
                 objReader4.Close()
                 FileClose(fileNo7)
             End If
@@ -621,9 +636,8 @@ Module Module3
 
         Try
             Using writer As New StreamWriter(strPath & "DX425News\txt\mng_full.txt_1", False, Encoding.Default)
-                ' The list box holds the bulletin entries first and the existing master after
-                ' them. Each record is there as its full line followed by its callsign alone.
-                ' Walking backwards puts master items ahead of bulletin items in ary_mng_data.
+                ' ListBox1 is sorted, so a callsign alone sorts ahead of its full lines, and the
+                ' backward walk records those full lines before it in ary_mng_data.
                 For i As Integer = Form1.ListBox1.Items.Count - 1 To 0 Step -1
                     If Trim(Form1.ListBox1.Items(i).ToString) <> "" Then
                         Dim delimStr As String = ","

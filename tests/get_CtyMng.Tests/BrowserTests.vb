@@ -8,6 +8,7 @@ Public Class BrowserTests
             Assert.True(ProgramRun.WaitFor(Function() run.File("mng_full.txt").Contains("JW5XX,@LA5XX,#1702,2026_12_05")), "mng_full.txt not rebuilt")
             Assert.Equal("5 December 2026", run.Setting("DX425News_update"))
             Assert.Contains("A35XX,@ZL1ABC_direct_@ZL1DEF_buro,#1702,2026_12_05", run.File("mng_full.txt"))
+            Assert.Contains("ZD7XX,@G0ABC_direct,#1702,2026_12_05", run.File("mng_full.txt"))
             Assert.Contains("VP8ABC,@G3XYZ,#1700,2026_11_14", run.File("mng_full.txt"))
             Assert.Contains("9G1AA,@G4XYZ_or_W1XYZ,#1702", run.File("DX425News\txt\mng_full.txt_0"))
             Assert.Equal("5R8ABC,@F6XYZ_CW,#1702,2026_12_05" & vbCrLf & "5R8ABC,@IK2ABC_SSB,#1702,2026_12_05" & vbCrLf,
