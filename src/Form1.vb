@@ -712,6 +712,8 @@ Public Class Form1
             buf = thw_call
             iFind = 0
             get_code_flag = 0
+            get_code = ""
+            get_qth = ""
 
             ary_entity_Unique_callsign_find_flag = 0
             ' index1 is -1 here whenever there is no exact match. If buf is empty, the prefix loop
@@ -979,8 +981,7 @@ Public Class Form1
 
                 tenso_fp = 0
 
-                ' Button5_sub fills get_code and get_qth. When it finds no match, they keep the
-                ' values from the previous lookup.
+                ' Button5_sub fills get_code and get_qth. When it finds no match, they are empty.
                 Button5_sub()
                 send_code = get_code
                 send_qth = get_qth

@@ -29,10 +29,13 @@ Public Class ContactTests
             run.Send("VP8ABC")
             run.Send("JA1ABC/P")
             run.Send("DL/JA1XYZ")
-            WaitForRecords(run, 4)
+            ' A call that no prefix matches gets neither code nor QTH.
+            run.Send("ZS1ABC")
+            WaitForRecords(run, 5)
             Assert.Equal({"15 DATA.TXT: code=[141] QSL=[M] QTH=[Falkland Islands] Remarks1=[] Remarks2=[@G3XYZ]",
                           "15 DATA.TXT: code=[339] QSL=[] QTH=[Japan] Remarks1=[] Remarks2=[]",
-                          "15 DATA.TXT: code=[230] QSL=[] QTH=[Germany] Remarks1=[] Remarks2=[]"}, Records(run).Skip(1))
+                          "15 DATA.TXT: code=[230] QSL=[] QTH=[Germany] Remarks1=[] Remarks2=[]",
+                          "15 DATA.TXT: code=[] QSL=[] QTH=[] Remarks1=[] Remarks2=[]"}, Records(run).Skip(1))
         End Using
     End Sub
 
