@@ -317,7 +317,8 @@ Public Class Form1
             ' passed.
             If (FilePointer1 + FilePointer2) = 2 Then
 
-                auto_download = "yes"
+                ' No stored setting, as at the first start, counts as yes.
+                If auto_download = "" Then auto_download = "yes"
                 If auto_download = "yes" Then
 
                     ' SNo selects the branch of WebBrowser1_DocumentCompleted that parses the
@@ -328,25 +329,25 @@ Public Class Form1
 
                     SNo = 4
                     get_DX425News_url_sub()
+                End If
 
-                    ' Runs Button4_sub if the cty.dat check above did not, so the lookup lists
-                    ' exist even when cty.dat is current.
-                    If Button4_sub_flag = 0 Then
-                        Button4_sub()
-                        Button4_sub_flag = 1
-                    End If
+                ' Runs Button4_sub if the cty.dat check above did not, so the lookup lists
+                ' exist even when cty.dat is current.
+                If Button4_sub_flag = 0 Then
+                    Button4_sub()
+                    Button4_sub_flag = 1
+                End If
 
-                    Me.WindowState = FormWindowState.Minimized
+                Me.WindowState = FormWindowState.Minimized
 
-                    ' Without mng_full.txt, mng_full_mas_flag is left unchanged here.
-                    Dim mng_full_file As String = strPath & "mng_full.txt"
-                    If System.IO.File.Exists(mng_full_file) Then
-                        mng_full_mas_flag = 1
-                        read_mng_full_text_split_sub()
-                    Else
-                        MessageBox.Show("ファイル[" & mng_full_file & "]は存在しません。")
+                ' Without mng_full.txt, mng_full_mas_flag is left unchanged here.
+                Dim mng_full_file As String = strPath & "mng_full.txt"
+                If System.IO.File.Exists(mng_full_file) Then
+                    mng_full_mas_flag = 1
+                    read_mng_full_text_split_sub()
+                Else
+                    MessageBox.Show("ファイル[" & mng_full_file & "]は存在しません。")
 
-                    End If
                 End If
 
                 stop_DX_Entity_Window_sub()

@@ -15,13 +15,20 @@ Public Class StartTests
             Assert.Equal("no", run.Setting("thw_window_active"))
             Assert.Equal("no", run.Setting("this_window_active"))
             Assert.Equal("yes", run.Setting("auto_download"))
-            ' Read back on the next start, every key is written again, an unset one empty.
+            ' Read back on the next start, every key is written again, an unset one empty. With
+            ' updating turned off, nothing is fetched for cty.dat or the bulletins, and contacts are
+            ' still looked up.
             run.Stop()
+            run.WriteFile("get_CytMng.ini", run.File("get_CytMng.ini").Replace("auto_download=yes", "auto_download=no"))
             run.StartAndWait()
             For Each key In {"get_ver", "set_mng_rmks", "cty_dat_ver_ini", "DX425News_no_ini", "auto_download", "thw_window_active",
                              "cty_dat_update", "DX425News_update", "LoTW_Users_update", "disp_msgbox", "this_window_active"}
                 Assert.NotNull(run.Setting(key))
             Next
+            Assert.Equal(1, ProgramRun.Count(run.Requests, "country-files\.com/$"))
+            run.Send("4U1A")
+            Assert.True(ProgramRun.WaitFor(Function() run.LoggingProgram.Contains("code=[206]")), "no lookup")
+            Assert.Equal("no", run.Setting("auto_download"))
         End Using
     End Sub
 
