@@ -1584,15 +1584,15 @@ Public Class Form1
 
                             ' The text after "#" must be a whole number for CLng. Only even issue
                             ' numbers pass. The first even issue above DX425News_no_ini is saved
-                            ' to the ini file before DL_DX425News_sub downloads it, and the scan
-                            ' stops.
+                            ' to the ini file after DL_DX425News_sub has downloaded and read it,
+                            ' and the scan stops.
                             IsReady = (CLng(d(1)) And 1)
                             If IsReady = False Then
                                 If (Val(DX425News_no_ini) < Val(DX425News_no_web)) Then
                                     DX425News_no_ini = DX425News_no_web
-                                    IniFile.ini_write()
                                     DX425News_no_web_url = href
                                     DL_DX425News_sub()
+                                    IniFile.ini_write()
 
                                     Exit For
                                 End If

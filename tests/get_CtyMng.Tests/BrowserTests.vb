@@ -3,6 +3,17 @@ Public Class BrowserTests
     <Fact>
     Public Sub NewEvenBulletinIsParsedIntoTheManagerList()
         Using run As New ProgramRun()
+            ' A bulletin that cannot be downloaded is reported, ends the program and is tried again
+            ' on the next start.
+            Dim bulletin = Path.Combine(run.Site, "www.425dxn.org", "425", "bulletins", "1702.html")
+            IO.File.Move(bulletin, bulletin & ".away")
+            run.StartAndWait()
+            Dim form = ProgramRun.Window("^ LoTW : ")
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.UntitledBoxOver(form)), "no report")
+            ProgramRun.Xdotool("key Return")
+            Assert.True(run.Ended(), "still running after the report")
+            Assert.NotEqual("1702", run.Setting("DX425News_no_ini"))
+            IO.File.Move(bulletin & ".away", bulletin)
             run.StartAndWait()
             Assert.True(ProgramRun.WaitFor(Function() run.Setting("DX425News_no_ini") = "1702"), "bulletin not taken")
             Assert.True(ProgramRun.WaitFor(Function() run.File("mng_full.txt").Contains("JW5XX,@LA5XX,#1702,2026_12_05")), "mng_full.txt not rebuilt")
@@ -20,7 +31,7 @@ Public Class BrowserTests
             run.StartAndWait()
             run.Send("JW5XX")
             Assert.True(ProgramRun.WaitFor(Function() run.LoggingProgram.Contains("Remarks2=[@LA5XX]")), "the new manager is not found")
-            Assert.Equal(1, ProgramRun.Count(run.Requests, "1702\.html$"))
+            Assert.Equal(2, ProgramRun.Count(run.Requests, "1702\.html$"))
             Assert.Equal(0, ProgramRun.Count(run.Requests, "1703\.html$"))
         End Using
     End Sub
