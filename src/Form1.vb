@@ -1315,7 +1315,7 @@ Public Class Form1
             set_mng_rmks = "rmks1"
             RadioButton1.ForeColor = Color.Blue
         Else
-            RadioButton2.ForeColor = Color.Black
+            RadioButton1.ForeColor = Color.Black
         End If
         IniFile.ini_write()
     End Sub
@@ -1325,7 +1325,7 @@ Public Class Form1
             set_mng_rmks = "rmks2"
             RadioButton2.ForeColor = Color.Blue
         Else
-            RadioButton1.ForeColor = Color.Black
+            RadioButton2.ForeColor = Color.Black
         End If
         IniFile.ini_write()
     End Sub
@@ -1764,7 +1764,7 @@ Public Class Form1
     ''' bucket. The call must match exactly, including any "/" part.
     ''' </summary>
     Private Sub search_LoTW_User_split_sub()
-        index_lotw = 0
+        index_lotw = -1
         disp_flag = 0
 
         str1 = Strings.Left(thw_call, 1)

@@ -550,40 +550,41 @@ Module Module4
 
 
     ''' <summary>
-    ''' There is no Try here, so a missing file or a short row raises the exception to the caller.
+    ''' There is no Try here, so a missing file or a short row raises the exception to the caller,
+    ''' and Using closes the file first.
     ''' The lists are never cleared, so a second call appends a second copy of every row.
     ''' </summary>
     Public Sub read_cty_dir_csv_sub()
 
         fileName41 = strPath + "cty_dir.csv"
 
-        Dim Reader As New System.IO.StreamReader(fileName41, System.Text.Encoding.Default)
-        Dim tmp As String
-        ' The first line is read and discarded as a header, so row one of the lists is the file's
-        ' second line.
-        tmp = Reader.ReadLine
+        Using Reader As New System.IO.StreamReader(fileName41, System.Text.Encoding.Default)
+            Dim tmp As String
+            ' The first line is read and discarded as a header, so row one of the lists is the file's
+            ' second line.
+            tmp = Reader.ReadLine
 
-        ' Each iteration reads one data row and adds one entry to every list, which keeps them the
-        ' same length.
-        Do Until Reader.Peek = -1
-            tmp = Reader.ReadLine()
-            Dim sps1() As String = {","}
-            sps1 = tmp.Split(sps1, System.StringSplitOptions.None)
-            Buffer1 = Trim(sps1(1))
-            Buffer2 = Trim(sps1(2))
-            ' Continent comes from column 5 and entity from column 4, the reverse of their order
-            ' in the file. Every row needs at least six fields, or this indexing throws.
-            Buffer3 = Trim(sps1(5))
-            Buffer4 = Trim(sps1(4))
+            ' Each iteration reads one data row and adds one entry to every list, which keeps them the
+            ' same length.
+            Do Until Reader.Peek = -1
+                tmp = Reader.ReadLine()
+                Dim sps1() As String = {","}
+                sps1 = tmp.Split(sps1, System.StringSplitOptions.None)
+                Buffer1 = Trim(sps1(1))
+                Buffer2 = Trim(sps1(2))
+                ' Continent comes from column 5 and entity from column 4, the reverse of their order
+                ' in the file. Every row needs at least six fields, or this indexing throws.
+                Buffer3 = Trim(sps1(5))
+                Buffer4 = Trim(sps1(4))
 
-            beem_ary.Add(Buffer1)
-            thw_code_ary.Add(Buffer2)
-            continent_ary.Add(Buffer3)
-            entity_ary.Add(Buffer4)
+                beem_ary.Add(Buffer1)
+                thw_code_ary.Add(Buffer2)
+                continent_ary.Add(Buffer3)
+                entity_ary.Add(Buffer4)
 
-        Loop
+            Loop
 
-        Reader.Close()
+        End Using
 
     End Sub
 
