@@ -1586,8 +1586,8 @@ Public Class Form1
                             ' numbers pass. The first even issue above DX425News_no_ini is saved
                             ' to the ini file after DL_DX425News_sub has downloaded and read it,
                             ' and the scan stops.
-                            IsReady = (CLng(d(1)) And 1)
-                            If IsReady = False Then
+                            IsOdd = (CLng(d(1)) And 1)
+                            If IsOdd = False Then
                                 If (Val(DX425News_no_ini) < Val(DX425News_no_web)) Then
                                     DX425News_no_ini = DX425News_no_web
                                     DX425News_no_web_url = href

@@ -33,7 +33,7 @@ Module Module1
     Public List_ary(500) As String 'ダウンロードする元のファイル名(部分)格納用
     Public URL_ary(500) As String 'ダウンロードURL格納用
     Public f_name_ary(500) As String 'ダウンロード先ipfilter.dat格納用
-    Public IsReady As Boolean
+    Public IsOdd As Boolean
     Public PendingCount As Integer
     Public disp_msgbox As String
     ''' <summary>
