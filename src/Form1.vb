@@ -978,7 +978,7 @@ Public Class Form1
                 send_rmks1 = ""
                 send_rmks2 = ""
                 send_mng = ""
-                MngReceived = ""
+                got_mng = ""
 
                 tenso_fp = 0
 
@@ -1021,13 +1021,13 @@ Public Class Form1
 
                         If find_mng_flag = 1 Then
 
-                            send_mng = MngReceived
+                            send_mng = got_mng
 
 
                         End If
                     End If
 
-                    ' code_qth_MNG_send_to_THW_sub reads send_mng and MngReceived, so the manager
+                    ' code_qth_MNG_send_to_THW_sub reads send_mng and got_mng, so the manager
                     ' search above must run first.
                     code_qth_MNG_send_to_THW_sub()
 
@@ -1206,7 +1206,7 @@ Public Class Form1
             find_mng_flag = 0
             index1 = ary_thw_callsign.IndexOf(thw_call)
             If index1 >= 0 Then
-                MngReceived = ary_mng_callsign(index1)
+                got_mng = ary_mng_callsign(index1)
                 find_mng_flag = 1
 
             End If
@@ -1238,9 +1238,9 @@ Public Class Form1
                 cmmd = 14    'QSL_VIA データファイル REMARKS2行目
             End If
             CopyData.dwData = cmmd
-            MngReceived = MngReceived
-            cbuff = "" & MngReceived
-            got_mng_Len = Len(MngReceived)
+            got_mng = got_mng
+            cbuff = "" & got_mng
+            got_mng_Len = Len(got_mng)
 
             CopyData.cbData = got_mng_Len + 1
             CopyData.lpData = cbuff
@@ -1265,9 +1265,9 @@ Public Class Form1
         If send_mng <> "" Then
             send_qsl = "M"
             If set_mng_rmks = "rmks1" Then
-                send_rmks1 = MngReceived
+                send_rmks1 = got_mng
             ElseIf set_mng_rmks = "rmks2" Then
-                send_rmks2 = MngReceived
+                send_rmks2 = got_mng
             End If
         End If
 

@@ -99,7 +99,7 @@ Module Module2
     ''' Fixed length of 256 characters; shorter assignments are padded with spaces.
     ''' </summary>
     <VBFixedString(256)> Public cbuff As String 'Í ListViewSendMessage
-    Public MngReceived As String
+    Public got_mng As String
     Public got_mng_Len As Integer
     Public set_mng_rmks As String
 

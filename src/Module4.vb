@@ -367,7 +367,7 @@ Module Module4
     End Sub
 
     ''' <summary>
-    ''' This looks up thw_call in the bucket for its first character. It sets MngReceived and
+    ''' This looks up thw_call in the bucket for its first character. It sets got_mng and
     ''' find_mng_flag = 1 on a hit. It also resets disp_flag to 0 on every call.
     ''' </summary>
     Public Sub search_mng_full_text_split_sub()
@@ -458,8 +458,8 @@ Module Module4
 
 
         ' The flag goes to 1 only after a manager is read. When the station is missing,
-        ' MngReceived keeps whatever the previous search left there, so callers must test
-        ' find_mng_flag rather than MngReceived.
+        ' got_mng keeps whatever the previous search left there, so callers must test
+        ' find_mng_flag rather than got_mng.
         find_mng_flag = 0
 
         ' IndexOf returns the first match only. If a station appears more than once in the file,
@@ -470,77 +470,77 @@ Module Module4
             ' order as the thw list searched above.
             Select Case Hamlog.str1
                 Case "A"
-                    MngReceived = mng_callsign_A_ary(index_thw)
+                    got_mng = mng_callsign_A_ary(index_thw)
                 Case "B"
-                    MngReceived = mng_callsign_B_ary(index_thw)
+                    got_mng = mng_callsign_B_ary(index_thw)
                 Case "C"
-                    MngReceived = mng_callsign_C_ary(index_thw)
+                    got_mng = mng_callsign_C_ary(index_thw)
                 Case "D"
-                    MngReceived = mng_callsign_D_ary(index_thw)
+                    got_mng = mng_callsign_D_ary(index_thw)
                 Case "E"
-                    MngReceived = mng_callsign_E_ary(index_thw)
+                    got_mng = mng_callsign_E_ary(index_thw)
                 Case "F"
-                    MngReceived = mng_callsign_F_ary(index_thw)
+                    got_mng = mng_callsign_F_ary(index_thw)
                 Case "G"
-                    MngReceived = mng_callsign_G_ary(index_thw)
+                    got_mng = mng_callsign_G_ary(index_thw)
                 Case "H"
-                    MngReceived = mng_callsign_H_ary(index_thw)
+                    got_mng = mng_callsign_H_ary(index_thw)
                 Case "I"
-                    MngReceived = mng_callsign_I_ary(index_thw)
+                    got_mng = mng_callsign_I_ary(index_thw)
                 Case "J"
-                    MngReceived = mng_callsign_J_ary(index_thw)
+                    got_mng = mng_callsign_J_ary(index_thw)
                 Case "K"
-                    MngReceived = mng_callsign_K_ary(index_thw)
+                    got_mng = mng_callsign_K_ary(index_thw)
                 Case "L"
-                    MngReceived = mng_callsign_L_ary(index_thw)
+                    got_mng = mng_callsign_L_ary(index_thw)
                 Case "M"
-                    MngReceived = mng_callsign_M_ary(index_thw)
+                    got_mng = mng_callsign_M_ary(index_thw)
                 Case "N"
-                    MngReceived = mng_callsign_N_ary(index_thw)
+                    got_mng = mng_callsign_N_ary(index_thw)
                 Case "O"
-                    MngReceived = mng_callsign_O_ary(index_thw)
+                    got_mng = mng_callsign_O_ary(index_thw)
                 Case "P"
-                    MngReceived = mng_callsign_P_ary(index_thw)
+                    got_mng = mng_callsign_P_ary(index_thw)
                 Case "Q"
-                    MngReceived = mng_callsign_Q_ary(index_thw)
+                    got_mng = mng_callsign_Q_ary(index_thw)
                 Case "R"
-                    MngReceived = mng_callsign_R_ary(index_thw)
+                    got_mng = mng_callsign_R_ary(index_thw)
                 Case "S"
-                    MngReceived = mng_callsign_S_ary(index_thw)
+                    got_mng = mng_callsign_S_ary(index_thw)
                 Case "T"
-                    MngReceived = mng_callsign_T_ary(index_thw)
+                    got_mng = mng_callsign_T_ary(index_thw)
                 Case "U"
-                    MngReceived = mng_callsign_U_ary(index_thw)
+                    got_mng = mng_callsign_U_ary(index_thw)
                 Case "V"
-                    MngReceived = mng_callsign_V_ary(index_thw)
+                    got_mng = mng_callsign_V_ary(index_thw)
                 Case "W"
-                    MngReceived = mng_callsign_W_ary(index_thw)
+                    got_mng = mng_callsign_W_ary(index_thw)
                 Case "X"
-                    MngReceived = mng_callsign_X_ary(index_thw)
+                    got_mng = mng_callsign_X_ary(index_thw)
                 Case "Y"
-                    MngReceived = mng_callsign_Y_ary(index_thw)
+                    got_mng = mng_callsign_Y_ary(index_thw)
                 Case "Z"
-                    MngReceived = mng_callsign_Z_ary(index_thw)
+                    got_mng = mng_callsign_Z_ary(index_thw)
                 Case "0"
-                    MngReceived = mng_callsign_0_ary(index_thw)
+                    got_mng = mng_callsign_0_ary(index_thw)
                 Case "1"
-                    MngReceived = mng_callsign_1_ary(index_thw)
+                    got_mng = mng_callsign_1_ary(index_thw)
                 Case "2"
-                    MngReceived = mng_callsign_2_ary(index_thw)
+                    got_mng = mng_callsign_2_ary(index_thw)
                 Case "3"
-                    MngReceived = mng_callsign_3_ary(index_thw)
+                    got_mng = mng_callsign_3_ary(index_thw)
                 Case "4"
-                    MngReceived = mng_callsign_4_ary(index_thw)
+                    got_mng = mng_callsign_4_ary(index_thw)
                 Case "5"
-                    MngReceived = mng_callsign_5_ary(index_thw)
+                    got_mng = mng_callsign_5_ary(index_thw)
                 Case "6"
-                    MngReceived = mng_callsign_6_ary(index_thw)
+                    got_mng = mng_callsign_6_ary(index_thw)
                 Case "7"
-                    MngReceived = mng_callsign_7_ary(index_thw)
+                    got_mng = mng_callsign_7_ary(index_thw)
                 Case "8"
-                    MngReceived = mng_callsign_8_ary(index_thw)
+                    got_mng = mng_callsign_8_ary(index_thw)
                 Case "9"
-                    MngReceived = mng_callsign_9_ary(index_thw)
+                    got_mng = mng_callsign_9_ary(index_thw)
             End Select
 
             find_mng_flag = 1

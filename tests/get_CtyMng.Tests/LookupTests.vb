@@ -81,7 +81,7 @@ Public Class LookupTests
         thw_call = "VP8ABC"
         search_mng_full_text_split_sub()
         Assert.Equal(1, find_mng_flag)
-        Assert.Equal("@G3XYZ", MngReceived)
+        Assert.Equal("@G3XYZ", got_mng)
         thw_call = "VP8ZZZ"
         search_mng_full_text_split_sub()
         Assert.Equal(0, find_mng_flag)
