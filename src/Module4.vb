@@ -100,7 +100,7 @@ Module Module4
     ''' This fills ary_thw_callsign and ary_mng_callsign as one flat pair of parallel lists, one
     ''' entry per accepted line, in file order.
     ''' </summary>
-    Public Sub read_mng_full_txt_sub()
+    Public Sub read_thw_callsign_full_txt_sub()
         Try
             fileName41 = strPath + "mng_full.txt"
 
@@ -168,7 +168,7 @@ Module Module4
             fileName41 = strPath + "mng_full.txt"
 
 
-            ' Like read_mng_full_txt_sub, this reads the file in the system ANSI code page.
+            ' Like read_thw_callsign_full_txt_sub, this reads the file in the system ANSI code page.
             Dim Reader As New System.IO.StreamReader(fileName41, System.Text.Encoding.Default)
 
             FilePointer = 0
