@@ -160,7 +160,6 @@ Public Class Form1
 
             FilePointer1 = 0
             FilePointer2 = 0
-            FilePointer3 = 0
 
             FilePointer3 = 1
 
@@ -387,7 +386,7 @@ Public Class Form1
             cmmd = 15    'Windows申送りコマンド　DATA.TXT 形式　
             CopyData.dwData = cmmd
             cbuff = "" & tmp
-            send_str_Len = LenB(CStr(tmp))
+            send_str_Len = LenB(tmp)
 
             ' cbData is the length from LenB plus one.
             CopyData.cbData = send_str_Len + 1
@@ -523,7 +522,6 @@ Public Class Form1
                 ' the primary prefix and 8 the comma-separated alias list.
                 Dim d() As String = tmp.Split(c, StringSplitOptions.None)
                 entity_name = d(0)
-                entity = d(7)
                 entity = Trim(d(7))
 
                 PrintLine(fileNo12, entity & "," & entity_name & "," & FilePointer.ToString)
@@ -910,8 +908,8 @@ Public Class Form1
             ' Splitting on CR alone leaves the LF of each CRLF at the start of the next field. VB
             ' Trim removes only spaces, so these Replace calls strip the line breaks here and for
             ' code and QTH below.
-            thw_call = Replace(thw_call, Chr(13), "")
-            thw_call = Replace(thw_call, Chr(10), "")
+            thw_call = Replace(thw_call, vbCr, "")
+            thw_call = Replace(thw_call, vbLf, "")
             thw_call = Replace(thw_call, vbCrLf, "")
             Buffer1 = thw_call
 
@@ -938,11 +936,11 @@ Public Class Form1
             '-------------------------------------------------------------------------------
             thw_code = Trim(d2(8))
             thw_qth = Trim(d2(12))
-            thw_code = Replace(thw_code, Chr(13), "")
-            thw_code = Replace(thw_code, Chr(10), "")
+            thw_code = Replace(thw_code, vbCr, "")
+            thw_code = Replace(thw_code, vbLf, "")
             thw_code = Replace(thw_code, vbCrLf, "")
-            thw_qth = Replace(thw_qth, Chr(13), "")
-            thw_qth = Replace(thw_qth, Chr(10), "")
+            thw_qth = Replace(thw_qth, vbCr, "")
+            thw_qth = Replace(thw_qth, vbLf, "")
             thw_qth = Replace(thw_qth, vbCrLf, "")
 
 
@@ -1114,7 +1112,7 @@ Public Class Form1
 
     ''' <summary>
     ''' The logging window gets command 30 with "3" before the popup and "4" after it. The popup
-    ''' closes itself after one second, and 64 selects the information icon.
+    ''' closes itself after one second and shows the information icon.
     ''' </summary>
     Private Sub disp_LoTW_User_sub_msgbox()
         disp_flag = 1
@@ -1128,7 +1126,7 @@ Public Class Form1
         thw_Minimized_sub()
 
         Dim ret As New System.Windows.Forms.DialogResult
-        ret = CreateObject("WScript.Shell").Popup("　　　ＬｏＴＷ　Ｕｓｅｒ", 1, thw_call, 64)
+        ret = CreateObject("WScript.Shell").Popup("　　　ＬｏＴＷ　Ｕｓｅｒ", 1, thw_call, MessageBoxIcon.Information)
 
         thw_Normal_sub()
     End Sub
@@ -1238,7 +1236,6 @@ Public Class Form1
                 cmmd = 14    'QSL_VIA データファイル REMARKS2行目
             End If
             CopyData.dwData = cmmd
-            got_mng = got_mng
             cbuff = "" & got_mng
             got_mng_Len = Len(got_mng)
 
@@ -1296,7 +1293,7 @@ Public Class Form1
         cmmd = 15    'Windows申送りコマンド　DATA.TXT 形式　
         CopyData.dwData = cmmd
         cbuff = "" & str_thw_code_qth_qsl_mng
-        send_str_Len = LenB(CStr(str_thw_code_qth_qsl_mng))
+        send_str_Len = LenB(str_thw_code_qth_qsl_mng)
 
         CopyData.cbData = send_str_Len + 1
         CopyData.lpData = cbuff
@@ -1383,8 +1380,8 @@ Public Class Form1
             Dim sr As New System.IO.StreamReader(save_fileName1, System.Text.Encoding.Default)
             While sr.Peek <> -1
                 tmp = sr.ReadLine()
-                tmp = Replace(tmp, Chr(13), vbCrLf)
-                tmp = Replace(tmp, Chr(10), vbCrLf)
+                tmp = Replace(tmp, vbCr, vbCrLf)
+                tmp = Replace(tmp, vbLf, vbCrLf)
                 ' A line break after each ">" puts one tag per line for the second pass.
                 tmp = Replace(tmp, ">", ">" & vbCrLf)
                 PrintLine(fileNo16, tmp)
@@ -1996,8 +1993,8 @@ Public Class Form1
             Dim sr As New System.IO.StreamReader(save_fileName1, System.Text.Encoding.Default)
             While sr.Peek <> -1
                 tmp = sr.ReadLine()
-                tmp = Replace(tmp, Chr(13), vbCrLf)
-                tmp = Replace(tmp, Chr(10), vbCrLf)
+                tmp = Replace(tmp, vbCr, vbCrLf)
+                tmp = Replace(tmp, vbLf, vbCrLf)
                 tmp = Replace(tmp, ">", ">" & vbCrLf)
                 PrintLine(fileNo16, tmp)
 
