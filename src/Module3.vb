@@ -53,7 +53,7 @@ Module Module3
                 System.IO.Directory.CreateDirectory(destDirectory)
                 Dim destPath As String = System.IO.Path.Combine(destDirectory, filename)
                 Dim inStream As System.IO.Stream = zipFile.GetInputStream(zipEntry)
-                Dim reader As New System.IO.FileStream(destPath, IO.FileMode.Create, IO.FileAccess.Write)
+                Dim outStream As New System.IO.FileStream(destPath, IO.FileMode.Create, IO.FileAccess.Write)
                 Dim data(2047) As Byte
 
                 ' Read returns 0 only at the end of the entry. Each read writes what arrived, at
@@ -64,11 +64,11 @@ Module Module3
                     If numBytes = 0 Then
                         Exit While
                     Else
-                        reader.Write(data, 0, numBytes)
+                        outStream.Write(data, 0, numBytes)
                     End If
                 End While
 
-                reader.Close()
+                outStream.Close()
                 inStream.Close()
             End If
             zipFile.Close()
