@@ -3,10 +3,10 @@
 ' Only what WebBrowser, HtmlDocument, HtmlElement and HtmlElementCollection reach for the program's
 ' calls does work: Navigate fetches the page (https://HOST/PATH from STUB_WEB_BASE/HOST/PATH when
 ' that is set) and raises the load events that end in DocumentCompleted, later, from the message
-' loop, as a browser does; the document gives its elements by tag name and attributes; an input's
-' InnerText is its value; a click on a submit button submits its form; InnerText is the text with
-' each block element on a line of its own. HtmlAgilityPack parses the HTML. Everything else is
-' empty.
+' loop, as a browser does; Reload (WebBrowser.Refresh) loads the page shown again; the document
+' gives its elements by tag name and attributes; an input's InnerText is its value; a click on a
+' submit button submits its form; InnerText is the text with each block element on a line of its
+' own. HtmlAgilityPack parses the HTML. Everything else is empty.
 Imports System.Net
 Imports System.Reflection
 Imports System.Runtime.Remoting.Activation
@@ -45,6 +45,7 @@ Namespace Mono.WebKit
 
         Private ReadOnly handlers As New Dictionary(Of String, [Delegate])
         Private current As Document
+        Private currentForm As String
 
         Friend Sub New()
             MyBase.New(GetType(IWebBrowser))
@@ -88,11 +89,15 @@ Namespace Mono.WebKit
 
         ''' <summary>Fetches the page and raises the load events, from the message loop when there is one.</summary>
         Friend Sub Load(url As String, Optional form As String = Nothing)
+            Later(Sub() LoadNow(url, form))
+        End Sub
+
+        Private Shared Sub Later(work As Action)
             Dim context = SynchronizationContext.Current
             If context Is Nothing Then
-                LoadNow(url, form)
+                work()
             Else
-                context.Post(Sub(state) LoadNow(url, form), Nothing)
+                context.Post(Sub(state) work(), Nothing)
             End If
         End Sub
 
@@ -113,6 +118,7 @@ Namespace Mono.WebKit
                 Console.Error.WriteLine("mono-webkit: " & url & ": " & ex.Message)
             End Try
             current = New Document(Me, url, html)
+            currentForm = form
             Raise("LoadCommited", New LoadCommitedEventArgs(url))
             Raise("LoadFinished", New LoadFinishedEventArgs(url))
         End Sub
@@ -143,8 +149,16 @@ Namespace Mono.WebKit
         Public Sub Home() Implements INavigation.Home
         End Sub
         Public Sub Reload() Implements INavigation.Reload
+            Reload(ReloadOption.None)
         End Sub
+        ''' <summary>
+        ''' Loads the page shown when the reload runs, after the loads already asked for, again with
+        ''' the form it was sent with; nothing before the first page.
+        ''' </summary>
         Public Sub Reload(opt As ReloadOption) Implements INavigation.Reload
+            Later(Sub()
+                      If current IsNot Nothing Then LoadNow(current.Url, currentForm)
+                  End Sub)
         End Sub
         Public Sub [Stop]() Implements INavigation.Stop
         End Sub

@@ -39,6 +39,7 @@ Public Class BrowserTests
     <Fact>
     Public Sub JarlMemberSearchShowsTheResultLines()
         Using run As New ProgramRun()
+            run.WriteFile("get_CytMng.ini", "[Config]" & vbCrLf & "get_ver=0.11" & vbCrLf & "this_window_active=yes" & vbCrLf)
             run.StartAndWait()
             Assert.True(ProgramRun.WaitFor(Function() run.Requests.Contains("MemberSearch.aspx?Language=Jp")))
             run.Send("JA1ABC")
@@ -46,6 +47,15 @@ Public Class BrowserTests
             run.Send("JA9ZZZ")
             Assert.True(ProgramRun.WaitFor(Function() run.Requests.Contains("txtCallSign=JA9ZZZ")))
             Assert.True(ProgramRun.WaitFor(Function() Not ProgramRun.HasWindow("^○ YES$")), "Label10 kept the last member")
+            ' Under Mono a modal box, here the JARL help, reloads the search page when it opens and
+            ' closes; the next JA call is still searched.
+            Dim form = run.ShowForm()
+            ProgramRun.Click("^MenuStrip1$", 170, 10)
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.UntitledBoxOver(form), 10), "no JARL help box")
+            ProgramRun.Xdotool("key Return")
+            run.Send("JA3XYZ")
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.HasWindow("^○ NO$")), "no member lines after the box")
+            Assert.False(run.Ended(1), "the program ended")
         End Using
     End Sub
 End Class
