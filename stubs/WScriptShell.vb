@@ -6,7 +6,9 @@ Imports System.Runtime.InteropServices
 Public Class WScriptShell
     ''' <summary>
     ''' Shows text under title with an OK button and closes itself after secondsToWait seconds
-    ''' (0: waits for the button). Returns -1 when it closed itself, 1 when OK was pressed.
+    ''' (0: waits for the button). Returns -1 when it closed itself, 1 when OK was pressed. As
+    ''' WScript.Shell's box, it has no owner and leaves the program's windows enabled; the call
+    ''' returns when it closes, and the program's messages go on being handled meanwhile.
     ''' </summary>
     Public Function Popup(ByVal text As String, Optional ByVal secondsToWait As Integer = 0,
                           Optional ByVal title As String = "Windows Script Host",
@@ -37,7 +39,13 @@ Public Class WScriptShell
                                        End Sub
                 timer.Start()
             End If
-            box.ShowDialog()
+            Dim closed = False
+            AddHandler box.FormClosed, Sub() closed = True
+            box.Show()
+            Do Until closed
+                Application.DoEvents()
+                Threading.Thread.Sleep(10)
+            Loop
         End Using
         Return result
     End Function

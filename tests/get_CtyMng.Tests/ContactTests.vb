@@ -72,6 +72,14 @@ Public Class ContactTests
             Dim log = run.LoggingProgram
             Assert.True(log.IndexOf("30 3") < log.IndexOf("30 4"))
             Assert.Equal(1, ProgramRun.Count(log, "^30 3$"))
+            ' The popup leaves the form enabled: no page is reloaded, and the member search that
+            ' JA1ABC started before its popup is kept.
+            Assert.Equal(1, ProgramRun.Count(run.Requests, "indbulle\.html$"))
+            run.Send("JA1ABC")
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.Count(run.LoggingProgram, "^30 4$") = 2))
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.HasWindow("^LoTW User$") AndAlso ProgramRun.HasWindow("^○ YES$")), "JA1ABC lost a line")
+            run.Send("JA3XYZ")
+            Assert.True(ProgramRun.WaitFor(Function() ProgramRun.HasWindow("^○ NO$")), "the next JA call is not searched")
         End Using
     End Sub
 
